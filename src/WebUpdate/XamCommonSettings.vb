@@ -288,7 +288,7 @@ Public Class XamCommonSettings
     ''' the process needs rights to that hive. It ignores any product name given to the file
     ''' methods. The caller disposes the key.
     ''' </summary>
-    Private Shared Function GetSettingRegistry() As RegistryKey
+    Friend Shared Function GetSettingRegistry() As RegistryKey
         Dim _assembly As AssemblyInfo = New AssemblyInfo(System.Reflection.Assembly.GetExecutingAssembly())
         Dim subKey As String = "Software" & Path.DirectorySeparatorChar & _assembly.CompanyName & Path.DirectorySeparatorChar & _assembly.ProductName
         Dim reg As RegistryKey = Global.Microsoft.Win32.Registry.LocalMachine.CreateSubKey(subKey)

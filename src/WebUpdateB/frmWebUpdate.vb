@@ -1444,7 +1444,7 @@ Public Class frmWebUpdate
             Dim bPDFFound As Boolean = False
 
             For Each sOrgFile In Directory.GetFiles(pv_sWorkDir, "*.*")
-                iPos = sOrgFile.LastIndexOf("\")
+                iPos = sOrgFile.LastIndexOfAny(New Char() {"\"c, "/"c})
                 iLen = Len(sOrgFile)
                 sDwnLodFile = sOrgFile.Substring(iPos + 1, (iLen - iPos - 1))
                 If Strings.Right(sOrgFile, 3).ToLower = "exe" Then
@@ -1535,6 +1535,18 @@ Public Class frmWebUpdate
             Return sResult
         End Try
 
+    End Function
+
+    'ダウンロード一覧（strctWebUpdate）でのそのファイルの年度
+    Private Function GetYearByFileName(ByVal sFileName As String) As Integer
+        Dim i As Integer
+
+        For i = 0 To UBound(strctWebUpdate)
+            If strctWebUpdate(i).sFileName.ToLower = sFileName.ToLower Then
+                Return strctWebUpdate(i).iYear
+            End If
+        Next
+        Return 0
     End Function
 
     Private Sub FileBackUp(ByVal sFileName As String)

@@ -4,12 +4,15 @@
 Public Module Dialogs
     Public ReadOnly Seen As New List(Of String)
     Public ReadOnly Answers As New Queue(Of DialogResult)
+    'Other modal windows, by name: each is handed once to its handler, which closes it.
+    Public ReadOnly Handlers As New Dictionary(Of String, Action(Of Form))
     Private WithEvents tmrAnswer As Timer
     Private dStarted As Date
 
     Public Sub Watch()
         Seen.Clear()
         Answers.Clear()
+        Handlers.Clear()
         If tmrAnswer Is Nothing Then
             tmrAnswer = New Timer() With {.Interval = 100}
         End If
@@ -26,6 +29,10 @@ Public Module Dialogs
             If frm.GetType().Name = "MessageBoxForm" AndAlso frm.Visible Then
                 Seen.Add(CStr(frm.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(frm)))
                 frm.DialogResult = If(Answers.Count > 0, Answers.Dequeue(), DialogResult.OK)
+            ElseIf frm.Visible AndAlso Handlers.ContainsKey(frm.Name) Then
+                Dim handler = Handlers(frm.Name)
+                Handlers.Remove(frm.Name)
+                handler(frm)
             End If
         Next
     End Sub

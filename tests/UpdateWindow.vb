@@ -22,6 +22,7 @@ Public Class UpdateWindow
         Run("SetPath")
         SetYear_Of_Enabled()
         Run("SetDataGrid")
+        Field("objMutex") = New Threading.Mutex()
     End Sub
 
     Public ReadOnly Property WorkDir As String
@@ -48,9 +49,13 @@ Public Class UpdateWindow
         End Set
     End Property
 
+    Public Function Control(sName As String) As Control
+        Return DirectCast(GetType(frmWebUpdate).GetProperty(sName, Flags).GetValue(Form), Control)
+    End Function
+
     ' The grid's rows as the user sees them.
     Public Function Grid() As DataTable
-        Dim dg = DirectCast(GetType(frmWebUpdate).GetProperty("dgWebUpdate", Flags).GetValue(Form), DataGrid)
+        Dim dg = DirectCast(Control("dgWebUpdate"), DataGrid)
         Return DirectCast(dg.DataSource, DataSet).Tables(dg.DataMember)
     End Function
 

@@ -1,5 +1,3 @@
-Imports System.Net
-
 ' J2 and J3: the list fetched from the update server's stand-in, and the download of the checked files.
 Public Class DownloadTests
     Private Shared ReadOnly Rows() As String = {

@@ -1,9 +1,5 @@
-Imports System.Net
-Imports System.Net.Sockets
-Imports System.Threading
-
 ' The update server's stand-in, run once in the test process on a free port and named as the proxy in the
-' settings that Installation writes. Each test lays out the served folder anew with List.
+' settings that Installation writes. Each test lays out the served folder anew with Window.
 Public Module Served
     Public ReadOnly Folder As String = Path.Combine(Path.GetTempPath(), "wub-served-" & Guid.NewGuid().ToString("N"))
     Private sPort As String
@@ -11,7 +7,7 @@ Public Module Served
     Public Sub Start()
         If sPort Is Nothing Then
             sPort = CStr(FreePort())
-            Dim server As New Thread(Sub() UpdateServer.Main({Folder, sPort})) With {.IsBackground = True}
+            Dim server As New Threading.Thread(Sub() UpdateServer.Main({Folder, sPort})) With {.IsBackground = True}
             server.Start()
         End If
         Installation.ProxyPort = sPort

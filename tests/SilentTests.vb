@@ -1,5 +1,3 @@
-Imports Microsoft.Win32
-
 ' J10: silent mode, its alert, and what it leaves for the main program.
 Public Class SilentTests
 

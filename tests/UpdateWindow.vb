@@ -1,6 +1,3 @@
-Imports System.Reflection
-Imports Mono.Data.Sqlite
-
 ' frmWebUpdate as its Load leaves it just past the user-registration check, which stays in force: settings
 ' loaded, work folder made, years enabled, grid set up. The tests of J2-J10 begin here and call the window's own
 ' methods and handlers.

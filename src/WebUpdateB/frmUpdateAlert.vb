@@ -1,5 +1,3 @@
-Imports WebUpdateB.mdlCommon
-
 Namespace WebUpdateB
 'サイレントモードで更新ファイルがあることを知らせる
 Public Class frmUpdateAlert

@@ -1,5 +1,3 @@
-Imports WebUpdateB.mdlCommon
-
 Namespace WebUpdateB
 'アップデートログ（strctUpdateLog）の一覧
 Public Class frmWebUpdHistory

@@ -1,8 +1,3 @@
-Imports System.IO
-Imports System.Security.Principal
-Imports System.Text.RegularExpressions
-Imports WebUpdate
-
 Namespace WebUpdateB
 Public Module mdlCommon
 

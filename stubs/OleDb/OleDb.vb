@@ -3,8 +3,6 @@
 ' Only the members frmWebUpdate calls. The work is handed on to SQLite through Mono.Data.Sqlite: here an .mdb file
 ' is an SQLite database. What Jet does and the program relies on is kept: "\" paths, a missing file is an error,
 ' the password is ignored, "?" parameters bind in order, LIKE with %, _ and [..] without regard to case, LEN and LEFT.
-Imports System.Text.RegularExpressions
-Imports Mono.Data.Sqlite
 
 Namespace System.Data.OleDb
 

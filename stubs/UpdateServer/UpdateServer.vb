@@ -3,10 +3,6 @@
 ' The program reaches it as its proxy (useProxy, proxyURL 127.0.0.1, proxyPort PORT), so a request names the
 ' whole address (GET http://update.example/Xam2010/.../WebUpdate_B.mdb); the address's path names the file under
 ' FOLDER. A missing file answers 404.
-Imports System.IO
-Imports System.Net
-Imports System.Net.Sockets
-Imports System.Text
 
 Public Module UpdateServer
     Public Sub Main(ByVal args() As String)

@@ -32,15 +32,18 @@ Public Class CloseTests
     End Sub
 
     <Test>
-    Public Sub AfterTheDataChangedTheRebuildIsOffered()
-        Dim win = Installed(New UpdateWindow(2010))
-        win.Field("pv_bBootRebuildDB") = True
+    Public Sub AfterARebuildWasAskedForItIsOffered()
+        Dim win = Installed(Served.Window("1, '2010-05-01', 0, 'http://update.example/Xam2010/', '-', 'rebuild', 1"))
+        Assert.AreEqual("", win.Run("InitTable"))
+        win.Run("DellWebUpdateDB")
         Dialogs.Watch()
+        Dialogs.Answers.Enqueue(DialogResult.OK)
         Dialogs.Answers.Enqueue(DialogResult.Yes)
 
+        win.Raise("btnDownLoad_Click")
         win.Raise("btnClose_Click")
 
-        Assert.AreEqual({"ここでデータベース再構築を行いますか？"}, Dialogs.Seen)
+        Assert.AreEqual({"0個のファイルをダウンロードしました。", "ここでデータベース再構築を行いますか？"}, Dialogs.Seen)
         Assert.That(Started(Installation.Dir).Single(), Does.StartWith("RebuildDB.exe "))
         Assert.IsTrue(File.Exists(Path.Combine(win.WorkDir, "___$$$BootRebuild$$$___.$$$")))
     End Sub

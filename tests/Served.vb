@@ -9,9 +9,23 @@ Public Module Served
             sPort = CStr(FreePort())
             Dim server As New Threading.Thread(Sub() UpdateServer.Main({Folder, sPort})) With {.IsBackground = True}
             server.Start()
+            Dim dUntil = Now.AddSeconds(10)
+            Do Until Listening() OrElse Now > dUntil
+                Threading.Thread.Sleep(50)
+            Loop
         End If
         Installation.ProxyPort = sPort
     End Sub
+
+    Private Function Listening() As Boolean
+        Try
+            Using client As New TcpClient("127.0.0.1", CInt(sPort))
+                Return True
+            End Using
+        Catch ex As SocketException
+            Return False
+        End Try
+    End Function
 
     Public Function FreePort() As Integer
         Dim listener As New TcpListener(IPAddress.Loopback, 0)

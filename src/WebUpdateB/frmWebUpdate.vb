@@ -1139,7 +1139,7 @@ Public Class frmWebUpdate
                     Exit Sub
                 End If
                 'チェックがオンであるレコードを操作の対象とする
-                '　ただし、ダウンロード先が“-”（半角マイナス）で終わる場合は、処理を行わない
+                '　ただし、ダウンロード先が“-”（半角マイナス）で終わる場合は、ダウンロードせずＤＢ再構築だけを指定する
 
                 If dt.Rows(iCount).Item(1) = True Then
                     sSaveFile = IIf(pv_bIsTestMode, Replace(dt.Rows(iCount).Item(6), "/Update/", "/Test/"), dt.Rows(iCount).Item(6)) & _
@@ -1202,6 +1202,8 @@ Public Class frmWebUpdate
                         End If
 
                         iCnt = iCnt + 1
+                    Else
+                        pv_bBootRebuildDB = True
                     End If
 
                 End If

@@ -23,6 +23,7 @@ Public Module Dialogs
     Private Sub tmrAnswer_Tick(sender As Object, e As EventArgs) Handles tmrAnswer.Tick
         If Now > dStarted.AddMinutes(1) Then
             Seen.Add("(timed out)")
+            tmrAnswer.Stop()
             Application.ExitThread()
         End If
         For Each frm As Form In New List(Of Form)(Application.OpenForms.Cast(Of Form))

@@ -34,8 +34,7 @@ Public Class CloseTests
     <Test>
     Public Sub AfterARebuildWasAskedForItIsOffered()
         Dim win = Installed(Served.Window("1, '2010-05-01', 0, 'http://update.example/Xam2010/', '-', 'rebuild', 1"))
-        Assert.AreEqual("", win.Run("InitTable"))
-        win.Run("DellWebUpdateDB")
+        win.List()
         Dialogs.Watch()
         Dialogs.Answers.Enqueue(DialogResult.OK)
         Dialogs.Answers.Enqueue(DialogResult.Yes)
@@ -51,8 +50,7 @@ Public Class CloseTests
     <Test>
     Public Sub ADownloadedProgramIsStartedOnClose()
         Dim win = Installed(Served.Window("1, '2010-05-01', 2010, 'http://update.example/Xam2010/Prog/', 'Setup2010.exe', 'program', 1"))
-        Assert.AreEqual("", win.Run("InitTable"))
-        win.Run("DellWebUpdateDB")
+        win.List()
         Dialogs.Watch()
 
         win.Raise("btnDownLoad_Click")

@@ -7,11 +7,10 @@ Public Class DownloadTests
         "4, '2010-05-01', 2010, 'http://update.example/Xam2010/Doc/PDF/', 'D001x.pdf', 'D', 4",
         "5, '2010-05-01', 2010, 'http://update.example/Xam2010/Prog/', 'Setup2010.exe', 'program', 1"}
 
-    ' The window as its Load leaves it after the list: InitTable, then the list file deleted.
+    ' The window as its Load leaves it after the list.
     Private Shared Function Listed() As UpdateWindow
         Dim win = Served.Window(Rows)
-        Assert.AreEqual("", win.Run("InitTable"))
-        win.Run("DellWebUpdateDB")
+        win.List()
         Return win
     End Function
 

@@ -4,7 +4,7 @@ Public Class GridTests
     <Test>
     Public Sub AClickOnTheCheckColumnTogglesItAndOneOnTheTextLeavesIt()
         Dim win = Served.Window("1, '2010-05-01', 2010, 'http://update.example/Xam2010/Doc/PDF/', 'A001x.pdf', 'no address', 1")
-        Assert.AreEqual("", win.Run("InitTable"))
+        win.List()
         Dim dg = DirectCast(win.Control("dgWebUpdate"), DataGrid)
         ' The window's Load would run if it were shown, so the grid is shown on a window of its own.
         Dim host As New Form With {.ClientSize = dg.Size}

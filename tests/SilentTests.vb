@@ -26,8 +26,7 @@ Public Class SilentTests
         Dim win = Served.Window("1, '2010-05-01', 2010, 'http://update.example/Xam2010/Doc/PDF/', 'A001x.pdf', 'A', 1")
         win.Field("pv_bSilentMode") = True
         win.Field("pv_sUpdateFile") = "00000000"
-        Assert.AreEqual("", win.Run("InitTable"))
-        win.Run("DellWebUpdateDB")
+        win.List()
         pb_bAutoUpdate = True
         Dialogs.Watch()
 

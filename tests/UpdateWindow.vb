@@ -28,6 +28,12 @@ Public Class UpdateWindow
         End Get
     End Property
 
+    ' What Load does next: the list read from the server (InitTable, which must succeed), then its file deleted.
+    Public Sub List()
+        Assert.AreEqual("", Run("InitTable"))
+        Run("DellWebUpdateDB")
+    End Sub
+
     Public Function Run(sMethod As String, ParamArray args() As Object) As Object
         Return GetType(frmWebUpdate).GetMethod(sMethod, Flags).Invoke(Form, args)
     End Function

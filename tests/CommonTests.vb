@@ -44,6 +44,8 @@ Public Class CommonTests
     Public Sub GetURLFindsTheFirstAddressInAText()
         Assert.AreEqual("https://update.example/info/2010.html", GetURL("詳しくはhttps://update.example/info/2010.html をご覧ください。http://other.example/"))
         Assert.AreEqual("http://update.example/a?b=1", GetURL("（http://update.example/a?b=1）"))
+        Assert.AreEqual("http://update.example/a.html", GetURL("A (http://update.example/a.html)"))
+        Assert.AreEqual("http://update.example/c.html", GetURL("<http://update.example/c.html>"))
         Assert.AreEqual("", GetURL("アドレスなし ftp://update.example/"))
     End Sub
 

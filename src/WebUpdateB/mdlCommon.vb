@@ -112,7 +112,7 @@ Public Module mdlCommon
 
     '文中の最初の http:// または https:// のアドレス
     Public Function GetURL(ByVal sText As String) As String
-        Return Regex.Match(sText & "", "https?://[\x21-\x7E]+").Value
+        Return Regex.Match(sText & "", "https?://[\x21-\x7E-[()<>""']]+").Value
     End Function
 
     Public Sub RecordWebUpdateTime()

@@ -36,6 +36,13 @@ Public Class MergeTests
         Dim sMissing = Path.Combine(win.DB, "Missing.mdb")
 
         Assert.AreEqual("ファイル[" & sMissing & "]がありません", win.Run("UpdateMDB", sMissing, Path.Combine(win.DB, "IndexTbl_B.mdb")))
+
+        ' A merge that fails is not reported as done, so the download is neither logged nor taken as made.
+        File.Delete(Path.Combine(win.DB, "IndexTbl_B.mdb"))
+        UpdateWindow.MakeDB(Path.Combine(win.WorkDir, "Index2010.mdb"), "src/Database/IndexTbl_B.sql")
+        Dialogs.Watch()
+        Assert.That(win.Run("MoveDocumentFiles"), Does.EndWith("IndexTbl_B.mdb]がありません"))
+        Assert.AreEqual({"データベースファイルのアップデートに失敗しました。"}, Dialogs.Seen)
     End Sub
 
     Private Shared Function Rows(sFile As String, sSql As String) As String()

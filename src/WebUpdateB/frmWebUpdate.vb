@@ -1103,6 +1103,9 @@ Public Class frmWebUpdate
                     MessageBox.Show(sWork)
                 End If
                 dgWebUpdate.Enabled = True
+                btnDownLoad.Enabled = True
+                btnStop.Enabled = False
+                btnClose.Enabled = True
                 Exit Sub
             End If
 
@@ -1118,6 +1121,9 @@ Public Class frmWebUpdate
                             MessageBox.Show(sWork)
                         End If
                         dgWebUpdate.Enabled = True
+                        btnDownLoad.Enabled = True
+                        btnStop.Enabled = False
+                        btnClose.Enabled = True
                         Exit Sub
                     End If
                 End If
@@ -1482,6 +1488,7 @@ Public Class frmWebUpdate
                     If sWork <> "" Then
                         MessageBox.Show(pv_csMsg_05, pb_csMsgTitle_01, _
                             MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+                        sResult = sWork
                     End If
 
                     System.IO.File.Delete(sOrgFile)
@@ -1999,6 +2006,7 @@ Public Class frmWebUpdate
 
         Catch ex As Exception
             sRc = ex.Message
+            cn.Close()
         End Try
 
         Return sRc
@@ -2096,6 +2104,7 @@ Public Class frmWebUpdate
 
         Catch ex As Exception
             sRc = ex.Message
+            cn.Close()
         End Try
 
         Return sRc
@@ -2182,6 +2191,7 @@ Public Class frmWebUpdate
 
         Catch ex As Exception
             sRc = ex.Message
+            cn.Close()
         End Try
 
         Return sRc
@@ -2354,6 +2364,7 @@ Public Class frmWebUpdate
 
         Catch ex As Exception
             sRc = ex.Message
+            cn.Close()
         End Try
 
         Return sRc

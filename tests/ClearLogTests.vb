@@ -1,4 +1,4 @@
-' J9: the hidden click sequence that empties the update log.
+' The hidden click sequence that empties the update log.
 Public Class ClearLogTests
     Private Shared ReadOnly Sequence() As String = {"Panel1_Click", "ProgressBar1_Click", "Panel1_Click", "ProgressBar1_Click", "Panel1_Click", "ProgressBar1_Click", "btnClose_MouseLeave"}
 

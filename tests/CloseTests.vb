@@ -1,4 +1,4 @@
-' J5 and J6: what the window starts when it closes, seen in the main program stand-in's record.
+' What the window starts when it closes, seen in the main program stand-in's record.
 Public Class CloseTests
 
     Private Shared Function Installed(win As UpdateWindow) As UpdateWindow

@@ -1,4 +1,4 @@
-' J2 and J3: the list fetched from the update server's stand-in, and the download of the checked files.
+' The list fetched from the update server's stand-in, and the download of the checked files.
 Public Class DownloadTests
     Private Shared ReadOnly Rows() As String = {
         "1, '2010-05-01', 2010, 'http://update.example/Xam2010/Doc/PDF/', 'A001x.pdf', 'A', 1",

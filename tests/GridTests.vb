@@ -1,4 +1,4 @@
-' J8: clicks on the grid.
+' Clicks on the grid.
 Public Class GridTests
 
     <Test>

@@ -1,4 +1,4 @@
-' J7: the update log, newest first, in frmWebUpdHistory.
+' The update log, newest first, in frmWebUpdHistory.
 Public Class HistoryTests
 
     <Test>

@@ -1,4 +1,4 @@
-' The rules that J2's list rests on, from a WebUpdate_B.mdb already in the work folder and the update log.
+' The rules that the list of updates rests on, from a WebUpdate_B.mdb already in the work folder and the update log.
 Public Class ListRulesTests
 
     Private Shared Function WindowWithList() As UpdateWindow

@@ -1,4 +1,4 @@
-' J4: a downloaded index database merged into the installed ones.
+' A downloaded index database merged into the installed ones.
 Public Class MergeTests
 
     <Test>

@@ -1,4 +1,4 @@
-' J11: XamCommonSettings saved and loaded back in each of its stores.
+' XamCommonSettings saved and loaded back in each of its stores.
 Public Class SettingsTests
     Private Const csProduct As String = "WebUpdateBTests"
 

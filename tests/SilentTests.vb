@@ -1,4 +1,4 @@
-' J10: silent mode, its alert, and what it leaves for the main program.
+' Silent mode, its alert, and what it leaves for the main program.
 Public Class SilentTests
 
     <Test>

@@ -1,4 +1,4 @@
-' J1: the start, as Sub Main runs it, up to the registration check.
+' The start, as Sub Main runs it, up to the registration check.
 Public Class StartTests
     Private Const csNotRegistered As String = "ユーザー登録が済んでいませんので、アップデートできません。"
     Private Const csNoData As String = "問題データがハードディスクにコピーされていませんので、アップデートできません。"

@@ -1,5 +1,5 @@
 ' frmWebUpdate as its Load leaves it just past the user-registration check, which stays in force: settings
-' loaded, work folder made, years enabled, grid set up. The tests of J2-J10 begin here and call the window's own
+' loaded, work folder made, years enabled, grid set up. The window tests begin here and call the window's own
 ' methods and handlers.
 Public Class UpdateWindow
     Private Const Flags As BindingFlags = BindingFlags.NonPublic Or BindingFlags.Instance

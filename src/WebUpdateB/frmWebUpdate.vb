@@ -20,7 +20,7 @@ Public Class frmWebUpdate
     Private pv_bSilentMode As Boolean = False
     Private pv_sUpdateFile As String
     Private pv_bIsTestMode As Boolean
-    Private pv_sLogFillName As String = "UpdateLog.mdb"
+    Private pv_sLogFileName As String = "UpdateLog.mdb"
     Private Const pv_csWebUpdateFileName As String = "WebUpdate_B.mdb"
     Private Const pv_csURL_UpdMdb2010 As String = "http://update.example/Xam2010/1zb7OeAj/TestDoc_B/"
     Private Const pv_csURL_UpdMdb As String = "http://update.example/Xam####/Update/TestDoc_B/"
@@ -450,7 +450,7 @@ Public Class frmWebUpdate
 
     Private Sub SetPath()
         Try
-            pv_sLogFillName = strctMySubject.sDatabaseDir & IsAppendSeparator(strctMySubject.sDatabaseDir) & pv_sLogFillName
+            pv_sLogFileName = strctMySubject.sDatabaseDir & IsAppendSeparator(strctMySubject.sDatabaseDir) & pv_sLogFileName
             pv_sWorkDir = strctMySubject.sDatabaseDir & IsAppendSeparator(strctMySubject.sDatabaseDir) & "Update\"
             If Not Directory.Exists(pv_sWorkDir) Then
                 Directory.CreateDirectory(pv_sWorkDir)
@@ -804,7 +804,7 @@ Public Class frmWebUpdate
                 sSQL = sSQL & " ORDER BY LEFT(UpdDate,10) Desc,ID"
             End If
 
-            cn.ConnectionString = "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & pv_sLogFillName & ";Persist Security Info=False"
+            cn.ConnectionString = "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & pv_sLogFileName & ";Persist Security Info=False"
             da = New OleDbDataAdapter(sSQL, cn)
 
             da.Fill(ds, pv_csDT_UpdateLog)
@@ -1279,7 +1279,7 @@ Public Class frmWebUpdate
                 sText = Trim(strctLog.sText)
             End If
 
-            cn.ConnectionString = "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & pv_sLogFillName & ";Persist Security Info=False"
+            cn.ConnectionString = "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & pv_sLogFileName & ";Persist Security Info=False"
             cn.Open()
             cmd = New OleDbCommand(sSQL, cn)
             cmd.Parameters.AddWithValue("@ID", strctLog.iID)
@@ -1315,7 +1315,7 @@ Public Class frmWebUpdate
             sSQL = sSQL & " VALUES("
             sSQL = sSQL & iID & ")"
 
-            cn.ConnectionString = "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & pv_sLogFillName & ";Persist Security Info=False"
+            cn.ConnectionString = "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & pv_sLogFileName & ";Persist Security Info=False"
             cn.Open()
             Try
                 cmd = New OleDbCommand(sSQL, cn)
@@ -1345,7 +1345,7 @@ Public Class frmWebUpdate
         Try
             sSQL = "DELETE FROM NoLoad"
 
-            cn.ConnectionString = "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & pv_sLogFillName & ";Persist Security Info=False"
+            cn.ConnectionString = "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & pv_sLogFileName & ";Persist Security Info=False"
             cn.Open()
 
             Try
@@ -1380,7 +1380,7 @@ Public Class frmWebUpdate
         Try
             sSQL = "SELECT ID FROM NoLoad"
 
-            cn.ConnectionString = "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & pv_sLogFillName & ";Persist Security Info=False"
+            cn.ConnectionString = "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & pv_sLogFileName & ";Persist Security Info=False"
             da = New OleDbDataAdapter(sSQL, cn)
             da.Fill(ds, pv_csDT_NoLoad)
 
@@ -1756,7 +1756,7 @@ Public Class frmWebUpdate
                     Exit Sub
             End Select
 
-            cn.ConnectionString = "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & pv_sLogFillName & ";Persist Security Info=False"
+            cn.ConnectionString = "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & pv_sLogFileName & ";Persist Security Info=False"
             cn.Open()
             '履歴ファイル消去
             sSQL = "DELETE FROM WebUpdateLog "

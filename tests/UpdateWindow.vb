@@ -31,7 +31,7 @@ Public Class UpdateWindow
     ' What Load does next: the list read from the server (InitTable, which must succeed), then its file deleted.
     Public Sub List()
         Assert.AreEqual("", Run("InitTable"))
-        Run("DellWebUpdateDB")
+        Run("DelWebUpdateDB")
     End Sub
 
     Public Function Run(sMethod As String, ParamArray args() As Object) As Object

@@ -382,7 +382,7 @@ Public Class frmWebUpdate
                 End If
             End If
 
-            Call DellWebUpdateDB()    'WebUpdate.mdbファイルの削除
+            Call DelWebUpdateDB()    'WebUpdate.mdbファイルの削除
 
             ProgressBar1.Value = 0
 
@@ -1413,7 +1413,7 @@ Public Class frmWebUpdate
 
     End Function
 
-    Private Function DellWebUpdateDB() As String
+    Private Function DelWebUpdateDB() As String
         Dim sWork As String = ""
 
         Try

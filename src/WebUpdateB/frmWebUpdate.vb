@@ -462,7 +462,6 @@ Public Class frmWebUpdate
 
     Private Function InitTable() As String
         Dim bEnable As Boolean
-        Dim sRc As String
         Dim sWork As String
         Dim lNendo As Integer
 
@@ -1446,11 +1445,8 @@ Public Class frmWebUpdate
         Dim iLen As Integer
         Dim iNendo As Integer
         Dim sInherenceDir As String = ""
-        Static sLastDir As String = ""
 
         Try
-            Dim bPDFFound As Boolean = False
-
             For Each sOrgFile In Directory.GetFiles(pv_sWorkDir, "*.*")
                 iPos = sOrgFile.LastIndexOfAny(New Char() {"\"c, "/"c})
                 iLen = Len(sOrgFile)
@@ -1908,7 +1904,6 @@ Public Class frmWebUpdate
 
     Private Function ExistTable(ByVal sTableName As String, _
         ByVal sArray() As String) As Boolean
-        Dim i As Integer
         Dim sWork As String
 
         For Each sWork In sArray
@@ -1940,10 +1935,8 @@ Public Class frmWebUpdate
         Dim dt_o As DataTable
         Dim db As DataRow
         Dim i As Integer
-        Dim j As Integer
         Dim iRowMax As Integer
         Dim iRowMax2 As Integer
-        Dim KEN As Integer
         Dim sSQL As String
         Dim oParams() As Object
 
@@ -2024,10 +2017,8 @@ Public Class frmWebUpdate
         Dim dt_o As DataTable
         Dim db As DataRow
         Dim i As Integer
-        Dim j As Integer
         Dim iRowMax As Integer
         Dim iRowMax2 As Integer
-        Dim KEN As Integer
         Dim sSQL As String
         Dim oParams() As Object
 
@@ -2122,10 +2113,8 @@ Public Class frmWebUpdate
         Dim dt_o As DataTable
         Dim db As DataRow
         Dim i As Integer
-        Dim j As Integer
         Dim iRowMax As Integer
         Dim iRowMax2 As Integer
-        Dim KEN As Integer
         Dim sSQL As String
         Dim oParams() As Object
 
@@ -2209,10 +2198,8 @@ Public Class frmWebUpdate
         Dim dt_o As DataTable
         Dim db As DataRow
         Dim i As Integer
-        Dim j As Integer
         Dim iRowMax As Integer
         Dim iRowMax2 As Integer
-        Dim KEN As Integer
         Dim sSQL As String
         Dim oParams() As Object
 

@@ -634,7 +634,7 @@ Public Class frmWebUpdate
 
     End Function
 
-    Private Function Get_UpdateMdb(Optional ByVal lNendo As Integer = 2010) As String
+    Private Function Get_UpdateMdb(Optional ByVal lNendo As Integer = pv_clNendo) As String
         'Webアップデート用mdBをdownload（現年度）
 
         Dim sRc As String = ""
@@ -671,7 +671,7 @@ Public Class frmWebUpdate
 
     End Function
 
-    Private Function Get_AllDataUpdateMDB(Optional ByVal lNendo As Integer = 2010) As String
+    Private Function Get_AllDataUpdateMDB(Optional ByVal lNendo As Integer = pv_clNendo) As String
         Dim sSQL As String = ""
         Dim cn As OleDbConnection = New OleDbConnection()
         Dim ds As New DataSet(pv_csDS_WebUpdate)
